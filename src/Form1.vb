@@ -15,9 +15,8 @@ Public Class Form1
         ' Prompt for the temperature to be converted.
         tempf = Val(InputBox("Enter the temperature in Fahrenheit: "))
         ' Gets the converted temperature.
-        Dim tempc As Single = (tempf - 32) * 0.5555
-        ' 212 gives 180 * 0.5555 = 99.99, slightly under 100; this value is returned after the
-        ' message box closes.
+        Dim tempc As Single = (tempf - 32) / 1.8
+        ' This value is returned after the message box closes.
         fahr_to_cel = tempc
         ' Displays the result.
         MsgBox("The value of" & Str(tempf) & " degrees Fahrenheit is equal to " & Str(tempc) & " degrees Celsius.")

@@ -62,4 +62,12 @@ Public Class ConverterTests
         Assert.Equal({"The value of 25 degrees Celsius is equal to 77 degrees Fahrenheit."}, Click("Button1", "25"))
         Assert.Equal({"The value of 0 degrees Celsius is equal to 32 degrees Fahrenheit."}, Click("Button1", ""))
     End Sub
+
+    <Fact>
+    Public Sub FahrToCelShowsAndReturnsCelsius()
+        Assert.Equal({"The value of 212 degrees Fahrenheit is equal to  100 degrees Celsius."}, Click("Button2", "212"))
+        Dim returned As Single
+        RunAnswering(Sub() returned = New Form1().fahr_to_cel(0), Dialogs("212", New List(Of String)))
+        Assert.Equal(100.0F, returned)
+    End Sub
 End Class
